@@ -1,0 +1,3 @@
+Public Class clsActor
+    Public Property FullName As String
+End Class

@@ -1,0 +1,3 @@
+Public Class clsCredit
+    Public Property FullName As String
+End Class
