@@ -53,15 +53,11 @@ Public Class ProfileSelectionTests
 
     <Fact>
     Public Sub ProfilerStartsWithTheIdAndAnEmptyPathRaises()
-        Dim Folder = Directory.CreateTempSubdirectory().FullName
-        Dim Script = Path.Combine(Folder, "profiler.sh")
-        File.WriteAllText(Script, $"#!/bin/sh{vbLf}echo ""$1"" > ""{Folder}/id.tmp""{vbLf}mv ""{Folder}/id.tmp"" ""{Folder}/id""{vbLf}")
-        File.SetUnixFileMode(Script, UnixFileMode.UserRead Or UnixFileMode.UserWrite Or UnixFileMode.UserExecute)
-
-        clsSettings.ProfilerPath = Script
-        clsProfiler.SelectProfile("12 34.5")
-        Assert.True(SpinWait.SpinUntil(Function() File.Exists(Path.Combine(Folder, "id")), 10000))
-        Assert.Equal("12 34.5", File.ReadAllText(Path.Combine(Folder, "id")).TrimEnd())
+        ' touch stands in for the Profiler: the ID, a path with a space, must arrive as one argument.
+        Dim ID = Path.Combine(Directory.CreateTempSubdirectory().FullName, "12 34.5")
+        clsSettings.ProfilerPath = "/usr/bin/touch"
+        clsProfiler.SelectProfile(ID)
+        Assert.True(SpinWait.SpinUntil(Function() File.Exists(ID), 10000))
 
         clsSettings.ProfilerPath = String.Empty
         Dim ex = Assert.Throws(Of FileNotFoundException)(Sub() clsProfiler.SelectProfile("1"))
