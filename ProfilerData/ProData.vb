@@ -26,8 +26,6 @@ Public Class ProData
     Public Sub Load(FileName As String, CollectionType As String)
         m_FileName = FileName
         m_CollectionType = CollectionType
-        ProfilerDictionary = New Dictionary(Of String, clsProfile)
-        TitleList = {}
         RunWorkerAsync()
     End Sub
 
