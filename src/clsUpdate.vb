@@ -63,20 +63,25 @@ Public Class clsUpdate
                 ' A failed download returns False without calling ShowError, unlike errors while
                 ' reading.
                 Return False
+            Finally
+                wc.Dispose()
             End Try
 
-            Dim sr As New IO.StreamReader(strstr)
+            ' Disposing the reader closes the download stream too, also when a read throws.
+            Using sr As New IO.StreamReader(strstr)
 
-            While (sr.Peek() >= 0)
-                ' Split() breaks on whitespace; only lines of exactly "name version" are kept, so
-                ' a name containing spaces is skipped. A repeated name throws on Add, which ends
-                ' the read.
-                Dim parts() As String = sr.ReadLine.Split()
-                If parts.Count = 2 Then
-                    dict.Add(parts(0), parts(1))
-                    Exists = True
-                End If
-            End While
+                While (sr.Peek() >= 0)
+                    ' Split() breaks on whitespace; only lines of exactly "name version" are kept, so
+                    ' a name containing spaces is skipped. A repeated name throws on Add, which ends
+                    ' the read.
+                    Dim parts() As String = sr.ReadLine.Split()
+                    If parts.Count = 2 Then
+                        dict.Add(parts(0), parts(1))
+                        Exists = True
+                    End If
+                End While
+
+            End Using
 
         Catch ex As Exception
             ShowError(ex)

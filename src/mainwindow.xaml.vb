@@ -20,6 +20,7 @@ Partial Public Class MainWindow
    Private m_Dict As Dictionary(Of String, clsProfile)
    Private m_List As ProData.TitleID()
    Private m_NewDataLoaded As Boolean = False
+   Private m_ErrorFlag As Integer
    ' ReSharper restore InconsistentNaming
 
    ' Profiler data object
@@ -81,6 +82,11 @@ Partial Public Class MainWindow
 
       If e.Cancelled Then
          txtShowProcessing.Text = "Aborted!"
+      ElseIf e.Error IsNot Nothing Then
+         ' An unreadable export is reported, not shown as an empty collection.
+         txtShowProcessing.Text = "Loading failed."
+         clsError.ShowError(e.Error)
+         Return
       Else
          txtShowProcessing.Text = $"{m_Dict.Count} profiles loaded."
          pbarLoad.Value = 100
@@ -193,8 +199,6 @@ Partial Public Class MainWindow
    ' Create relevant reference data from the input line
    Private Sub ExtractNameEntry(line As String)
 
-      Dim errorFlag = 0
-
       Try
 
          Dim birthYear = String.Empty
@@ -254,9 +258,9 @@ Partial Public Class MainWindow
 
       Catch ex As Exception
 
-         errorFlag += 1
+         m_ErrorFlag += 1
 
-         If errorFlag = 1 Then
+         If m_ErrorFlag = 1 Then
             clsError.ShowError(ex)
          End If
 
@@ -310,6 +314,7 @@ Partial Public Class MainWindow
 
          ' Initiate datatable
          m_DataTable.Clear()
+         m_ErrorFlag = 0
 
          ' Processing data
          Dim textBuf = Clipboard.GetText.Replace(Chr(&H0A), String.Empty)
