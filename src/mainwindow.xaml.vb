@@ -47,7 +47,7 @@ Partial Public Class MainWindow
 
             ' Add event handlers
             AddHandler m_objData.ProgressChanged, AddressOf objData_ProgressChanged
-            AddHandler m_objData.RunWorkerCompleted, AddressOf objData_RunWorkedCompleted
+            AddHandler m_objData.RunWorkerCompleted, AddressOf objData_RunWorkerCompleted
 
             ' Show the progress bar
             txtShowProcessing.Text = "Loading the xml file"
@@ -75,7 +75,7 @@ Partial Public Class MainWindow
 
    End Sub
 
-   Private Sub objData_RunWorkedCompleted(sender As Object, e As RunWorkerCompletedEventArgs)
+   Private Sub objData_RunWorkerCompleted(sender As Object, e As RunWorkerCompletedEventArgs)
 
       m_Dict = m_objData.ProfilerDictionary
       m_List = m_objData.TitleList
