@@ -153,23 +153,23 @@ Public Class winCheck
     Private Sub m_Bgw_DoWork(sender As Object, e As DoWorkEventArgs) Handles m_Bgw.DoWork
         Try
             Dim Count As Integer = 0
-            For Each m_Profile As clsProfile In m_Dict.Values
+            For Each Profile As clsProfile In m_Dict.Values
                 Count += 1
                 ' ProgressPercentage carries a profile count, not a percent. With 250 profiles it
                 ' reports 100 and 200, and the final call below reports 250.
                 If Count Mod 100 = 0 Then
                     m_Bgw.ReportProgress(Count)
                 End If
-                For Each Actor As clsActor In m_Profile.Actors
+                For Each Actor As clsActor In Profile.Actors
                     Dim CommonName As String = LookupName(Actor.FullName, "Actor")
                     If CommonName <> String.Empty Then
-                        AddToList(m_Profile, Actor.FullName, CommonName, "Actor", m_Link)
+                        AddToList(Profile, Actor.FullName, CommonName, "Actor", m_Link)
                     End If
                 Next
-                For Each Credit As clsCredit In m_Profile.Credits
+                For Each Credit As clsCredit In Profile.Credits
                     Dim CommonName As String = LookupName(Credit.FullName, "Crew")
                     If CommonName <> String.Empty Then
-                        AddToList(m_Profile, Credit.FullName, CommonName, "Crew", m_Link)
+                        AddToList(Profile, Credit.FullName, CommonName, "Crew", m_Link)
                     End If
                 Next
             Next
