@@ -211,7 +211,7 @@ Partial Public Class MainWindow
          Dim rightPart = line.Substring(pos1 + 1).Replace("[/a]", "")
          ' The link is the text between the first pair of double quotes, so a line without quotes
          ' throws here and is skipped.
-         Dim linkPartStrings = line.Split(Chr(&H22))
+         Dim linkPartStrings = line.Split(ControlChars.Quote)
          Dim link = linkPartStrings(1)
 
          ' Get birth year from name string
@@ -239,7 +239,7 @@ Partial Public Class MainWindow
 
          ' Find names
          Dim nameString = rightPart.Substring(pos3 + 1)
-         Dim names = nameString.Split(Chr(&H2F))
+         Dim names = nameString.Split("/"c)
 
          ' One row per credited name, all sharing the same common name, role, birth year and link.
          For Each Name As String In names
@@ -317,9 +317,9 @@ Partial Public Class MainWindow
          m_ErrorFlag = 0
 
          ' Processing data
-         Dim textBuf = Clipboard.GetText.Replace(Chr(&H0A), String.Empty)
+         Dim textBuf = Clipboard.GetText.Replace(ControlChars.Lf, String.Empty)
 
-         Dim lines = textBuf.Split(Chr(&H0D))
+         Dim lines = textBuf.Split(ControlChars.Cr)
 
          For Each line As String In lines
 
