@@ -34,16 +34,16 @@ Public Class clsUpdate
     Public Shared Function CheckUpdate(assembly As Reflection.Assembly) As String
         Dim Parts() As String = assembly.FullName.Split(",")
         Dim Name As String = Parts(0)
-        Dim Parts2() As String = Parts(1).Split("=")(1).Split(".")
-        Dim Ver As String = String.Join(".", Parts2(0), Parts2(1), Parts2(2))
+        Dim VersionParts() As String = Parts(1).Split("=")(1).Split(".")
+        Dim Ver As String = String.Join(".", VersionParts(0), VersionParts(1), VersionParts(2))
         Return CheckUpdate(Name, Ver)
     End Function
 
     Public Shared Function CheckUpdate() As String
         Dim Ver As Version = My.Application.Info.Version
         ' Revision is dropped so the string has the same three-part form as the list entries.
-        Dim major As String = $"{Ver.Major}.{Ver.Minor}.{Ver.Build}"
-        Return CheckUpdate(My.Application.Info.ProductName, major)
+        Dim CurrentVersion As String = $"{Ver.Major}.{Ver.Minor}.{Ver.Build}"
+        Return CheckUpdate(My.Application.Info.ProductName, CurrentVersion)
     End Function
 
 #Region "Private Members"
@@ -54,11 +54,11 @@ Public Class clsUpdate
             ' Rebuilt on every call, so entries from an earlier download do not carry over.
             dict = New Dictionary(Of String, String)
             Dim wc As New WebClient
-            Dim strstr As IO.Stream
+            Dim VersionStream As IO.Stream
 
             Try
                 wc.Headers.Add("User-Agent: Other")
-                strstr = wc.OpenRead(VersionFile)
+                VersionStream = wc.OpenRead(VersionFile)
             Catch ex As Exception
                 ' A failed download returns False without calling ShowError, unlike errors while
                 ' reading.
@@ -68,7 +68,7 @@ Public Class clsUpdate
             End Try
 
             ' Disposing the reader closes the download stream too, also when a read throws.
-            Using sr As New IO.StreamReader(strstr)
+            Using sr As New IO.StreamReader(VersionStream)
 
                 While (sr.Peek() >= 0)
                     ' Split() breaks on whitespace; only lines of exactly "name version" are kept, so

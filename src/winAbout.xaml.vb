@@ -26,8 +26,7 @@ Public Class winAbout
 
             txtProgram.Text = My.Application.Info.ProductName
             Dim Ver As Version = My.Application.Info.Version
-            Dim major = $"Version {Ver.Major}.{Ver.Minor}.{Ver.Build} {FileDate.ToShortDateString}"
-            txtVersion.Text = major
+            txtVersion.Text = $"Version {Ver.Major}.{Ver.Minor}.{Ver.Build} {FileDate.ToShortDateString}"
 
             txtCopyright.Text = My.Application.Info.Copyright
 
