@@ -20,7 +20,7 @@ Partial Public Class MainWindow
    Private m_Dict As Dictionary(Of String, clsProfile)
    Private m_List As ProData.TitleID()
    Private m_NewDataLoaded As Boolean = False
-   Private m_ErrorFlag As Integer
+   Private m_ErrorCount As Integer
    ' ReSharper restore InconsistentNaming
 
    ' Profiler data object
@@ -258,9 +258,9 @@ Partial Public Class MainWindow
 
       Catch ex As Exception
 
-         m_ErrorFlag += 1
+         m_ErrorCount += 1
 
-         If m_ErrorFlag = 1 Then
+         If m_ErrorCount = 1 Then
             clsError.ShowError(ex)
          End If
 
@@ -314,7 +314,7 @@ Partial Public Class MainWindow
 
          ' Initiate datatable
          m_DataTable.Clear()
-         m_ErrorFlag = 0
+         m_ErrorCount = 0
 
          ' Processing data
          Dim textBuf = Clipboard.GetText.Replace(ControlChars.Lf, String.Empty)
